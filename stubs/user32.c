@@ -25,7 +25,7 @@ static const char *open_file(void)
 void *FindWindowA(const char *lpClassName, const char *lpWindowName)
 {
     (void)lpWindowName;
-    return open_file() && lpClassName && strcmp(lpClassName, "TThwin") == 0 ? (void *)0x4A : NULL;
+    return open_file() && lpClassName && strcmp(lpClassName, "TThwin") == 0 ? (void *)1 : NULL;
 }
 
 intptr_t SendMessage(void *hWnd, uint32_t Msg, intptr_t wParam, const COPYDATASTRUCT *lParam)
