@@ -65,8 +65,9 @@ Public Class FormDriver
         Dim data As New MemoryStream()
         Dim int32 = Sub(v As Long) data.Write(BitConverter.GetBytes(CUInt(v And &HFFFFFFFFL)).Reverse().ToArray(), 0, 4)
         Dim text = Sub(s As String)
-                       int32(Encoding.UTF8.GetByteCount(s))
-                       data.Write(Encoding.UTF8.GetBytes(s), 0, Encoding.UTF8.GetByteCount(s))
+                       Dim bytes As Byte() = Encoding.UTF8.GetBytes(s)
+                       int32(bytes.Length)
+                       data.Write(bytes, 0, bytes.Length)
                    End Sub
         int32(&HADBCCBDAL) : int32(2) : int32(2) : text(id)
         data.WriteByte(1) : int32(0) : int32(-10) : data.Write(New Byte(7) {}, 0, 8) : int32(df)
