@@ -45,6 +45,8 @@ Public Class Form1
 
     Private Running As Boolean
     Private checkedCall As String
+    ' Guards IdouData, KoteiData and timer, which the receive thread and the UI thread share.
+    Private ReadOnly bufferLock As New Object()
     Private IdouData As String = ""
     Private KoteiData As String = ""
     Private IdouCount As Integer = 0
@@ -104,12 +106,17 @@ Public Class Form1
         If TextBox1.Text = Nothing Or TextBox1.Text = "Default" Then
             MessageBox.Show("ポート番号をセットして、一度終了・再起動させてください。")
         Else
-            ' Non-numeric port text makes Int32.Parse throw here.
-            Dim endPoint As New IPEndPoint(IPAddress.Any, Int32.Parse(TextBox1.Text))
-            udpClient = New UdpClient(endPoint)
-            udpClient.BeginReceive(New AsyncCallback(AddressOf ReceiveCallback), udpClient)
-            Label2.ForeColor = Color.Blue
-            Label2.Text = "Ready"
+            ' Port text that is not a number, or a port already in use, gets the same request as a
+            ' missing port, and nothing is received.
+            Try
+                Dim endPoint As New IPEndPoint(IPAddress.Any, Int32.Parse(TextBox1.Text))
+                udpClient = New UdpClient(endPoint)
+                udpClient.BeginReceive(New AsyncCallback(AddressOf ReceiveCallback), udpClient)
+                Label2.ForeColor = Color.Blue
+                Label2.Text = "Ready"
+            Catch ex As Exception
+                MessageBox.Show("ポート番号をセットして、一度終了・再起動させてください。")
+            End Try
         End If
 
     End Sub
@@ -211,25 +218,29 @@ Public Class Form1
                     ' strips this six-character prefix again with Substring(6).
                     matchString = qsyValue.ToString("D4") & "  "
 
+                    SyncLock bufferLock
+                        'timer未設定（Nothing)ならば設定する
+                        If timer Is Nothing Then
+                            ' One-shot 400 ms timer, created only when none is pending, so messages
+                            ' arriving within that window are shown in a single pass;
+                            ' ShowReceivedString sets it back to Nothing.
+                            timer = New System.Threading.Timer(AddressOf ShowReceivedString, Nothing, 400, Timeout.Infinite)
+                        End If
+
+                        ' Appended on the receive thread, then taken and cleared on the UI thread in
+                        ' ShowReceivedString.
+                        IdouData += matchString & ssDisp & vbCrLf
+                    End SyncLock
+                End If
+            Else
+                SyncLock bufferLock
                     'timer未設定（Nothing)ならば設定する
                     If timer Is Nothing Then
-                        ' One-shot 400 ms timer, created only when none is pending, so messages
-                        ' arriving within that window are shown in a single pass;
-                        ' ShowReceivedString sets it back to Nothing.
                         timer = New System.Threading.Timer(AddressOf ShowReceivedString, Nothing, 400, Timeout.Infinite)
                     End If
 
-                    ' Appended on the receive thread, then read and cleared on the UI thread in
-                    ' ShowReceivedString.
-                    IdouData += matchString & ssDisp & vbCrLf
-                End If
-            Else
-                'timer未設定（Nothing)ならば設定する
-                If timer Is Nothing Then
-                    timer = New System.Threading.Timer(AddressOf ShowReceivedString, Nothing, 400, Timeout.Infinite)
-                End If
-
-                KoteiData += ssDisp & vbCrLf
+                    KoteiData += ssDisp & vbCrLf
+                End SyncLock
 
             End If
         End If
@@ -252,11 +263,23 @@ Public Class Form1
                       ' Always Tokyo time in HH:mm, whatever the machine's time zone.
                       Dim timeString As String = String.Format("{0:D2}:{1:D2} ", hours, minutes)
 
+                      ' Takes the batch and clears the buffers and the timer at once, so a message
+                      ' received during this pass arms a new timer and is shown by the next pass.
+                      Dim idouBatch As String
+                      Dim koteiBatch As String
+                      SyncLock bufferLock
+                          idouBatch = IdouData
+                          koteiBatch = KoteiData
+                          timer = Nothing
+                          IdouData = ""
+                          KoteiData = ""
+                      End SyncLock
+
                       'ボタンを禁止する
                       Button1.Enabled = False
                       Button2.Enabled = False
 
-                      For Each line As String In IdouData.Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+                      For Each line As String In idouBatch.Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
                           If RichTextBox1.Text <> "" Then
                               ' Skips the offset and two spaces added in ReceiveCallback, so
                               ' duplicates are checked on the message text alone.
@@ -307,7 +330,7 @@ Public Class Form1
                           End If
                       Next
 
-                      For Each line As String In KoteiData.Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+                      For Each line As String In koteiBatch.Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
                           Dim myCall As String
                           Dim spaceIndex1 As Integer = 0
                           Dim spaceIndex2 As Integer = 0
@@ -360,11 +383,6 @@ Public Class Form1
                           End If
 
                       Next
-                      ' Clearing the timer lets the next received message arm a new one.
-                      timer = Nothing
-
-                      IdouData = ""
-                      KoteiData = ""
                       Button1.Enabled = True
                       Button2.Enabled = True
                       Button1.Focus()

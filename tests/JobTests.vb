@@ -11,6 +11,11 @@ Public Class JobTests
             Assert.Equal("Ready", d.Ctl(Of Label)("Label2").Text)
             Assert.Equal(Color.Blue, d.Ctl(Of Label)("Label2").ForeColor)
             Assert.Empty(d.Messages)
+            d.Ctl(Of TextBox)("TextBox1").Text = "5O911"
+            d.Restart()
+            d.Pump(Function() d.Messages.Count > 0)
+            Assert.Equal({"ポート番号をセットして、一度終了・再起動させてください。"}, d.Messages)
+            Assert.Equal("Waiting ", d.Ctl(Of Label)("Label2").Text)
         End Using
         Using d As New FormDriver(withPort:=False)
             d.Pump(Function() d.Messages.Count > 0)
@@ -48,6 +53,19 @@ Public Class JobTests
             Assert.All(lines, Sub(l) Assert.Contains(l.Substring(0, 5), times))
             Assert.Equal("移動局 (2)", d.Ctl(Of Label)("Label3").Text)
             Assert.Empty(d.Lines("RichTextBox2"))
+
+            ' A message that arrives while a pass is listing is shown by the next one.
+            Dim buffer = GetType(Form1).GetField("IdouData", BindingFlags.NonPublic Or BindingFlags.Instance)
+            Dim sentLate = False
+            AddHandler d.Ctl(Of Label)("Label3").TextChanged,
+                Sub()
+                    If sentLate Then Return
+                    sentLate = True
+                    d.Send("CQ JA9ZZZ 5555")
+                    Threading.SpinWait.SpinUntil(Function() CStr(buffer.GetValue(d.Form)).Contains("JA9ZZZ"), 5000)
+                End Sub
+            d.Send("CQ JA3CCC 2002")
+            d.Pump(Function() d.Lines("RichTextBox1").Length = 4)
         End Using
     End Sub
 
