@@ -44,7 +44,7 @@ Public Class Form1
     End Function
 
     Private Running As Boolean
-    Private checkedCall As String
+    Private checkedCall As String = ""
     ' Guards IdouData, KoteiData and timer, which the receive thread and the UI thread share.
     Private ReadOnly bufferLock As New Object()
     Private IdouData As String = ""
@@ -404,10 +404,11 @@ Public Class Form1
                     If (str(0) = "J"c AndAlso str(1) >= "A"c AndAlso str(1) <= "S"c) OrElse
                ((str(0) = "7"c OrElse str(0) = "8"c) AndAlso (str(1) >= "J"c AndAlso str(1) <= "N"c)) Then
 
-                        ' VB compares Nothing equal to "", so the first accepted call after start
-                        ' replaces the whole box text and becomes checkedCall.
-                        If checkedCall = "" AndAlso str.Length < 11 Then
-                            RichTextBox2.Text = str & vbCrLf
+                        ' While checkedCall is empty (at start, or after 復活 has taken off its last
+                        ' call), the next accepted call not yet in the box is added and becomes
+                        ' checkedCall.
+                        If checkedCall = "" AndAlso str.Length < 11 AndAlso Not RichTextBox2.Lines.Contains(str) Then
+                            RichTextBox2.AppendText(str & vbCrLf)
                             checkedCall = str
                             KoteiCount += 1
                             Label4.Text = "固定局 (" & KoteiCount.ToString & ")"
@@ -418,14 +419,14 @@ Public Class Form1
                         If checkedCall.Contains(str) = True Then
                             ' 何もしない         
                         ElseIf str.Length >= 11 Then
-                        ElseIf RichTextBox2.Text.Contains(str) Then
+                        ElseIf RichTextBox2.Lines.Contains(str) Then
                         Else
 
                             ' RichTextBox2にテキストを追加
                             RichTextBox2.AppendText(str & vbCrLf)
 
-                            ' Reached only when the call is shorter than 11 characters and is not
-                            ' found, as a substring, in checkedCall or the box text.
+                            ' Reached only when the call is shorter than 11 characters, is not
+                            ' found as a substring in checkedCall, and is no line of the box.
                             KoteiCount += 1
                             Label4.Text = "固定局 (" & KoteiCount.ToString & ")"
                         End If
@@ -497,7 +498,8 @@ Public Class Form1
     End Sub
 
     Private Sub RichTextBox1_MouseDown(sender As Object, e As MouseEventArgs) Handles RichTextBox1.MouseDown
-        If e.Button = MouseButtons.Right Then
+        ' The menu is made on the first right click and kept for the next ones.
+        If e.Button = MouseButtons.Right AndAlso RichTextBox1.ContextMenuStrip Is Nothing Then
             Dim copyMenuStrip As New ContextMenuStrip()
             Dim copyMenuItem As New ToolStripMenuItem("コピー")
 
@@ -515,7 +517,8 @@ Public Class Form1
     End Sub
 
     Private Sub RichTextBox2_MouseDown(sender As Object, e As MouseEventArgs) Handles RichTextBox2.MouseDown
-        If e.Button = MouseButtons.Right Then
+        ' The menu is made on the first right click and kept for the next ones.
+        If e.Button = MouseButtons.Right AndAlso RichTextBox2.ContextMenuStrip Is Nothing Then
             Dim copyMenuStrip As New ContextMenuStrip()
             Dim copyMenuItem As New ToolStripMenuItem("コピー")
 
