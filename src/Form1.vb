@@ -126,8 +126,8 @@ Public Class Form1
 
         Dim qsyValue As Integer
         Dim matchString As String
-        Dim strAry As String
-        Dim strAltAry As String
+        Dim highValue As Integer
+        Dim lowValue As Integer
         Dim remoteEP As IPEndPoint = Nothing
         Dim receivedBytes As Byte()
         Dim startIndex As Integer
@@ -201,16 +201,14 @@ Public Class Form1
             Dim re As New Regex("\d{4,}")
             If re.Match(ssDisp).Success Then
                 '移動局を表示
-                If receivedBytes.Length > 15 AndAlso receivedBytes.Length > If(Convert.ToInt32(receivedBytes(15)) = 4, 40, 42) Then
-                    If Convert.ToInt32(receivedBytes(15)) = 4 Then
-                        strAry = Hex(receivedBytes(39))
-                        strAltAry = Hex(receivedBytes(40))
+                If receivedBytes.Length > 15 AndAlso receivedBytes.Length > If(receivedBytes(15) = 4, 40, 42) Then
+                    If receivedBytes(15) = 4 Then
+                        highValue = receivedBytes(39)
+                        lowValue = receivedBytes(40)
                     Else
-                        strAry = Hex(receivedBytes(41))
-                        strAltAry = Hex(receivedBytes(42))
+                        highValue = receivedBytes(41)
+                        lowValue = receivedBytes(42)
                     End If
-                    Dim highValue As Integer = Convert.ToInt32(strAry, 16)
-                    Dim lowValue As Integer = Convert.ToInt32(strAltAry, 16)
                     ' The two bytes form a big-endian 16-bit value; for example 0x05 and 0xDC give
                     ' (5 << 8) + 220 = 1500.
                     qsyValue = (highValue << 8) + lowValue
@@ -545,7 +543,7 @@ Public Class Form1
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         Dim WndHwnd As IntPtr = IntPtr.Zero
 
-        Dim WindowHandle As Long
+        Dim WindowHandle As IntPtr
 
         Dim WindowTextClass As String = "TThwin"
         ' Looks the window up by class name only; a zero handle means the logging program is not
