@@ -78,9 +78,7 @@ Public Class Form1
             Dim key As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\SYDARA\QTH_Checker", True)
 
             If key IsNot Nothing Then
-                Dim Port As String = CStr(key.GetValue("Port", "Default"))
-
-                TextBox1.Text = Port
+                TextBox1.Text = CStr(key.GetValue("Port", "Default"))
                 key.Close()
             End If
         Catch ex As Exception
@@ -256,10 +254,8 @@ Public Class Form1
                       Dim tokyoTimeZone As TimeZoneInfo = TimeZoneInfo.FindSystemTimeZoneById(timeZoneId)
                       Dim tokyoTime As DateTime = TimeZoneInfo.ConvertTimeFromUtc(DateTime.UtcNow, tokyoTimeZone)
                       ' 時刻をHH:mm形式でフォーマット
-                      Dim hours As Integer = tokyoTime.Hour
-                      Dim minutes As Integer = tokyoTime.Minute
                       ' Always Tokyo time in HH:mm, whatever the machine's time zone.
-                      Dim timeString As String = String.Format("{0:D2}:{1:D2} ", hours, minutes)
+                      Dim timeString As String = String.Format("{0:D2}:{1:D2} ", tokyoTime.Hour, tokyoTime.Minute)
 
                       ' Takes the batch and clears the buffers and the timer at once, so a message
                       ' received during this pass arms a new timer and is shown by the next pass.
@@ -282,14 +278,11 @@ Public Class Form1
                               ' Skips the offset and two spaces added in ReceiveCallback, so
                               ' duplicates are checked on the message text alone.
                               Dim targetStr As String = line.Substring(6)
-                              Dim targetLen As Integer
 
-                              Dim rePN As New Regex("\d{4,}")
                               ' A line whose text after the first space starts with 8N or 8J plus
                               ' two word characters is never listed.
                               Dim re4 As New Regex("^(8[NJ]\w{2})")
                               Dim index1 As Integer = targetStr.IndexOf(" ")
-                              targetLen = targetStr.Length
                               If index1 <> -1 Then
                                   'スペースが存在する場合
                                   Dim targetString As String = targetStr.Substring(index1 + 1)
@@ -308,7 +301,7 @@ Public Class Form1
                                   End If
                               Else
                                   '14文字よりは短い文字数を移動局としてマッチさせる
-                                  If targetLen < 14 Then
+                                  If targetStr.Length < 14 Then
                                       If RichTextBox1.Text.Contains(targetStr) = False Then
                                           RichTextBox1.SelectionStart = RichTextBox1.TextLength
                                           RichTextBox1.ScrollToCaret()
@@ -369,10 +362,9 @@ Public Class Form1
                                       RichTextBox2.BeginInvoke(New Action(Of String)(AddressOf ShowCall), myCall)
                                   Else
 
-                                      Dim length As Integer = line.Length
                                       ' Text after the second space; for "JA1ABC JH2XYZ RR73" the
                                       ' second space is at 14 of 18, giving "RR73".
-                                      Dim myString As String = Strings.Right(line, length - spaceIndex2)
+                                      Dim myString As String = Strings.Right(line, line.Length - spaceIndex2)
                                       If myString.StartsWith("R-") OrElse myString.StartsWith("R+") OrElse myString.StartsWith("RR") OrElse myString.StartsWith("73") Then
                                           RichTextBox2.BeginInvoke(New Action(Of String)(AddressOf ShowCall), myCall)
                                       End If
@@ -466,9 +458,7 @@ Public Class Form1
             Dim key As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\SYDARA\QTH_Checker")
 
             If key IsNot Nothing Then
-                Dim PortNumber As String = TextBox1.Text
-
-                key.SetValue("Port", PortNumber)
+                key.SetValue("Port", TextBox1.Text)
                 key.Close()
             End If
         Catch ex As Exception
@@ -541,8 +531,6 @@ Public Class Form1
     End Sub
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
-        Dim WndHwnd As IntPtr = IntPtr.Zero
-
         Dim WindowHandle As IntPtr
 
         Dim WindowTextClass As String = "TThwin"
@@ -578,7 +566,6 @@ Public Class Form1
                 ' WM_COPYDATA, so the buffer stays valid while it is read.
                 Dim lpAddr As IntPtr = Marshal.StringToHGlobalAnsi(ssTXCall)
                 Try
-                    Dim sslen As Integer = ssTXCall.Length
                     nFlag = 1
                     ' dwData becomes 1 Or &H10000 = 65537.
                     nFlag = nFlag Or &H10000
@@ -587,7 +574,7 @@ Public Class Form1
                     data.dwData = nFlag
                     ' Counts the terminating null that StringToHGlobalAnsi appends, so "JA1ABC"
                     ' gives 7.
-                    data.cbData = sslen + 1
+                    data.cbData = ssTXCall.Length + 1
                     data.lpData = lpAddr
                     '文字列のアドレスがlpDataに入る
                     SendMessage(WindowHandle, WM_COPYDATA, Me.Handle, data)
@@ -616,8 +603,7 @@ Public Class Form1
         If searchString <> "" And checkedCall <> "" Then
             If checkedCall.Contains(searchString) Then
                 ' 見つかった場合は置換して結果を表示
-                Dim resultString As String = RemoveAndTrimString(checkedCall, searchString)
-                checkedCall = resultString
+                checkedCall = RemoveAndTrimString(checkedCall, searchString)
                 MessageBox.Show(searchString & "は復活しました")
             Else
                 '無かった場合は見つからないと表示する
