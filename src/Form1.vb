@@ -123,7 +123,7 @@ Public Class Form1
         Dim udp As UdpClient = CType(ar.AsyncState, UdpClient)
 
         Dim qsyValue As Integer
-        Dim matchString As String
+        Dim qsyString As String
         Dim highValue As Integer
         Dim lowValue As Integer
         Dim remoteEP As IPEndPoint = Nothing
@@ -212,7 +212,7 @@ Public Class Form1
                     qsyValue = (highValue << 8) + lowValue
                     ' D4 pads to at least four digits, so 850 becomes "0850  "; ShowReceivedString
                     ' strips this six-character prefix again with Substring(6).
-                    matchString = qsyValue.ToString("D4") & "  "
+                    qsyString = qsyValue.ToString("D4") & "  "
 
                     SyncLock bufferLock
                         'timer未設定（Nothing)ならば設定する
@@ -225,7 +225,7 @@ Public Class Form1
 
                         ' Appended on the receive thread, then taken and cleared on the UI thread in
                         ' ShowReceivedString.
-                        IdouData += matchString & ssDisp & vbCrLf
+                        IdouData += qsyString & ssDisp & vbCrLf
                     End SyncLock
                 End If
             Else
@@ -281,14 +281,14 @@ Public Class Form1
 
                               ' A line whose text after the first space starts with 8N or 8J plus
                               ' two word characters is never listed.
-                              Dim re4 As New Regex("^(8[NJ]\w{2})")
-                              Dim index1 As Integer = targetStr.IndexOf(" ")
-                              If index1 <> -1 Then
+                              Dim re8NJ As New Regex("^(8[NJ]\w{2})")
+                              Dim spaceIndex As Integer = targetStr.IndexOf(" ")
+                              If spaceIndex <> -1 Then
                                   'スペースが存在する場合
-                                  Dim targetString As String = targetStr.Substring(index1 + 1)
+                                  Dim textAfterSpace As String = targetStr.Substring(spaceIndex + 1)
 
-                                  ' targetStringが正規表現パターンにマッチするか確認
-                                  If Not re4.IsMatch(targetString) Then
+                                  ' textAfterSpaceが正規表現パターンにマッチするか確認
+                                  If Not re8NJ.IsMatch(textAfterSpace) Then
                                       ' Only appended when the same message text is not already in
                                       ' the box.
                                       If RichTextBox1.Text.Contains(targetStr) = False Then
@@ -322,7 +322,7 @@ Public Class Form1
                       Next
 
                       For Each line As String In koteiBatch.Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
-                          Dim myCall As String
+                          Dim senderCall As String
                           Dim spaceIndex1 As Integer = 0
                           Dim spaceIndex2 As Integer = 0
 
@@ -346,27 +346,27 @@ Public Class Form1
                           If spaceIndex2 > 0 Then
                               ' Takes the second word: for "CQ JA1ABC PM95" the spaces are at 3
                               ' and 10, so Mid(line, 4, 6) gives "JA1ABC".
-                              myCall = Mid(line, spaceIndex1 + 1, spaceIndex2 - spaceIndex1 - 1)
+                              senderCall = Mid(line, spaceIndex1 + 1, spaceIndex2 - spaceIndex1 - 1)
                           Else
-                              myCall = Mid(line, spaceIndex1 + 1)
+                              senderCall = Mid(line, spaceIndex1 + 1)
                           End If
 
                           ' Calls of four characters or fewer, or containing "/", are never passed
                           ' on.
-                          If myCall.Length > 4 Then
-                              If myCall.Contains("/") = False Then
+                          If senderCall.Length > 4 Then
+                              If senderCall.Contains("/") = False Then
 
                                   If line.StartsWith("CQ") Then
                                       ' Already on the UI thread; BeginInvoke queues ShowCall to
                                       ' run after this delegate returns.
-                                      RichTextBox2.BeginInvoke(New Action(Of String)(AddressOf ShowCall), myCall)
+                                      RichTextBox2.BeginInvoke(New Action(Of String)(AddressOf ShowCall), senderCall)
                                   Else
 
                                       ' Text after the second space; for "JA1ABC JH2XYZ RR73" the
                                       ' second space is at 14 of 18, giving "RR73".
-                                      Dim myString As String = Strings.Right(line, line.Length - spaceIndex2)
-                                      If myString.StartsWith("R-") OrElse myString.StartsWith("R+") OrElse myString.StartsWith("RR") OrElse myString.StartsWith("73") Then
-                                          RichTextBox2.BeginInvoke(New Action(Of String)(AddressOf ShowCall), myCall)
+                                      Dim reportString As String = Strings.Right(line, line.Length - spaceIndex2)
+                                      If reportString.StartsWith("R-") OrElse reportString.StartsWith("R+") OrElse reportString.StartsWith("RR") OrElse reportString.StartsWith("73") Then
+                                          RichTextBox2.BeginInvoke(New Action(Of String)(AddressOf ShowCall), senderCall)
                                       End If
                                   End If
                               End If
@@ -533,10 +533,10 @@ Public Class Form1
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         Dim WindowHandle As IntPtr
 
-        Dim WindowTextClass As String = "TThwin"
+        Dim WindowClassName As String = "TThwin"
         ' Looks the window up by class name only; a zero handle means the logging program is not
         ' running.
-        WindowHandle = FindWindow(WindowTextClass, 0)
+        WindowHandle = FindWindow(WindowClassName, 0)
         If WindowHandle = IntPtr.Zero Then
             MessageBox.Show("ハムログを開いてください。")
         Else
