@@ -1,4 +1,4 @@
-''' <summary>The rules that sort messages into the two lists (jobs J3 and J4), a test a list.</summary>
+''' <summary>The rules that sort messages into the mobile list and the fixed list, a test a list.</summary>
 Public Class FilterRuleTests
 
     <Fact>

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Reflection
 Imports Microsoft.Win32
 
-''' <summary>One test a job, through Form1 as the program joins it.</summary>
+''' <summary>Each thing the program does, run through Form1 as the program joins it.</summary>
 Public Class JobTests
 
     <Fact>
